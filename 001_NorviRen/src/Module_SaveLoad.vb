@@ -12,6 +12,11 @@ Module Module_SaveLoad
     Friend Keywords() As String
     Friend KeywordsLcase() As String
     Friend FileName As String
+    Friend RTB_Lines() As String
+    ''' <summary>
+    ''' The keys that are down now: Form1 adds each as it goes down and removes it as it comes up.
+    ''' </summary>
+    Friend KeysDown As New List(Of Keys)
 
     ''' <summary>
     ''' Removes every character from U+0590 to U+097F, not only the listed direction and embedding
@@ -85,6 +90,22 @@ Module Module_SaveLoad
         End If
         Return My.Computer.FileSystem.DirectoryExists(FolderName)
     End Function
+    ''' <summary>
+    ''' Opens the file in the text editor and returns when the editor is closed.
+    ''' </summary>
+    Friend Sub NotepadProcess_StartAndWait(ByVal fileName As String)
+        Dim p As Process = Process.Start("notepad.exe", """" & Pribevel.PlatformAdjustedFileName(fileName, "") & """")
+        p.WaitForExit()
+    End Sub
+    ''' <summary>
+    ''' Returns once the key (a Keys value) is up, so that holding it does not repeat the command.
+    ''' </summary>
+    Friend Sub WaitKeyOff(ByVal key As Integer)
+        Do While KeysDown.Contains(CType(key, Keys))
+            Application.DoEvents()
+            Threading.Thread.Sleep(10)
+        Loop
+    End Sub
 #End Region
 
 #Region "Form Limit Position"

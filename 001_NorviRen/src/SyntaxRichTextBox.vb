@@ -378,7 +378,7 @@ Public Class SyntaxRichTextBox
         Next keyword
     End Sub
     Private Function IsCompleteWord(l As String, position As Integer, length As Integer) As Boolean
-        If position > 1 Then
+        If position > 0 Then
             If IsLetterOrSpaceOrNumber(l(position - 1)) Then Return False
         End If
         If position + length < l.Length Then
@@ -444,7 +444,8 @@ Public Class SyntaxRichTextBox
     Friend Sub SelectLines(FirstLine As Integer, LastLine As Integer)
         Dim FirstChar As Integer = GetFirstCharIndexFromLine(FirstLine)
         Dim LastChar As Integer = GetFirstCharIndexFromLine(LastLine) + RTB_Lines(LastLine).Length - 1
-        Me.Select(FirstChar, LastChar - FirstChar)
+        ' An empty last line gives -1, which Mono's Select refuses.
+        Me.Select(FirstChar, Math.Max(0, LastChar - FirstChar))
     End Sub
 
     Friend Function GetFirstSelectedLine() As Integer
@@ -608,6 +609,15 @@ Public Class SyntaxRichTextBox
         start = i
         lenght = f - i
     End Sub
+    Private Function GetCompleteWord_Short(text As String, selectionIndex As Integer) As String
+        Dim start As Integer
+        Dim lenght As Integer
+        FindWordPointers_ShortWords(text, selectionIndex, start, lenght)
+        Return text.Substring(start, lenght)
+    End Function
+    Private Function IsWholeWord(text As String, index As Integer, word As String) As Boolean
+        Return IsCompleteWord(text, index, word.Length)
+    End Function
     '============
     '===== MISC
     '============
@@ -664,7 +674,7 @@ Public Class SyntaxRichTextBox
 
         Dim lineWithCursor As Integer = GetLineFromCharIndex(SelectionStart)
         For i As Integer = lineWithCursor + 1 To 99999999
-            If i >= RTB_Lines.Length - 1 Then
+            If i > RTB_Lines.Length - 1 Then
                 Beep() : i = 0
             End If
             If i = lineWithCursor Then Exit For
@@ -689,7 +699,7 @@ Public Class SyntaxRichTextBox
 
         Dim lineWithCursor As Integer = GetLineFromCharIndex(SelectionStart)
         For i As Integer = lineWithCursor + 1 To 99999999
-            If i >= RTB_Lines.Length - 1 Then
+            If i > RTB_Lines.Length - 1 Then
                 Beep() : i = 0
             End If
             If i = lineWithCursor Then Exit For
@@ -711,6 +721,7 @@ Public Class SyntaxRichTextBox
     '===== INDENT and COMMENT  
     '============
     Friend Sub IndentSelectedLines(increment As Integer)
+        RTB_Lines = Lines
         If RTB_Lines.Length > 0 Then
             ' A pending typed edit is recorded first, so undoing the indent returns to the typed
             ' text rather than an older snapshot.

@@ -1,0 +1,115 @@
+Imports NorviRen
+
+Public Class CommandTests
+    Inherits EditorTest
+
+    <Fact>
+    Public Sub UndoAndRedo_GoBackAndForthThroughTheControlsSnapshots()
+        Dim f As Form1 = Start("Beep" & vbLf & "Wait 1")
+        Assert.False(f.RTB.Editor_CanUndo)
+        SelectText(f, 0, 0, 4)
+        f.menu_Delete.PerformClick()
+        Assert.Equal("", f.RTB.Lines(0))
+        Assert.True(f.RTB.Editor_CanUndo)
+        f.menu_Undo.PerformClick()
+        Assert.Equal({"Beep", "Wait 1"}, f.RTB.Lines.Take(2))
+        Assert.True(f.RTB.Editor_CanRedo)
+        f.menu_Redo.PerformClick()
+        Assert.Equal("", f.RTB.Lines(0))
+        Assert.False(f.RTB.Editor_CanRedo)
+    End Sub
+
+    <Fact>
+    Public Sub History_GoesBackAndForward()
+        Dim f As Form1 = Start("Wait 1" & vbLf & "Beep" & vbLf & "Wait 2")
+        SelectText(f, 0, 1)
+        f.menu_NextOccurrence.PerformClick()
+        Dim found As Integer = f.RTB.SelectionStart
+        Assert.True(f.RTB.Editor_CanHistoryBack)
+        f.menu_HistoryBack.PerformClick()
+        Assert.Equal(0, f.RTB.SelectionStart)
+        Assert.True(f.RTB.Editor_CanHistoryForward)
+        f.menu_HistoryForward.PerformClick()
+        Assert.Equal(found, f.RTB.SelectionStart)
+    End Sub
+
+    <Fact>
+    Public Sub CutCopyPasteAndDelete_ChangeTheText()
+        Dim f As Form1 = Start("Beep" & vbLf & "Wait 1" & vbLf & "Wait 2")
+        SelectText(f, 0, 0, 4)
+        f.menu_Cut.PerformClick()
+        Assert.Equal("Beep", Clipboard.GetText)
+        Assert.Equal("", f.RTB.Lines(0))
+        SelectText(f, 1, 0, 4)
+        f.menu_Copy.PerformClick()
+        Assert.Equal("Wait", Clipboard.GetText)
+        SelectText(f, 0, 0)
+        f.menu_Paste.PerformClick()
+        Assert.Equal("Wait", f.RTB.Lines(0))
+        SelectText(f, 2, 4, 2)
+        f.menu_Delete.PerformClick()
+        Assert.Equal("Wait", f.RTB.Lines(2))
+    End Sub
+
+    <Fact>
+    Public Sub IndentAndOutdent_TheSelectedLines()
+        Dim f As Form1 = Start("Beep" & vbLf & "Wait 1" & vbLf & "Wait 2")
+        SelectText(f, 0, 1, 7)
+        f.menu_Indent.PerformClick()
+        Assert.Equal({vbTab & "Beep", vbTab & "Wait 1", "Wait 2"}, f.RTB.Lines.Take(3))
+        f.menu_Outdent.PerformClick()
+        Assert.Equal({"Beep", "Wait 1", "Wait 2"}, f.RTB.Lines.Take(3))
+    End Sub
+
+    <Fact>
+    Public Sub CommentAndUncomment_TheSelectedLines()
+        Dim f As Form1 = Start(vbTab & "Beep" & vbLf & vbTab & "Wait 1" & vbLf & "Wait 2")
+        SelectText(f, 0, 1, 7)
+        f.menu_Comment.PerformClick()
+        Assert.Equal({vbTab & "'Beep", vbTab & "'Wait 1", "Wait 2"}, f.RTB.Lines.Take(3))
+        f.menu_Uncomment.PerformClick()
+        Assert.Equal({vbTab & "Beep", vbTab & "Wait 1", "Wait 2"}, f.RTB.Lines.Take(3))
+    End Sub
+
+    <Fact>
+    Public Sub TabsToSpacesAndBack()
+        Dim f As Form1 = Start(vbTab & "Beep" & vbLf & vbTab & vbTab & "Wait 1")
+        f.menu_TabsToSpaces.PerformClick()
+        Assert.Equal({"    Beep", "        Wait 1"}, f.RTB.Lines.Take(2))
+        f.menu_SpacesToTabs.PerformClick()
+        Assert.Equal({vbTab & "Beep", vbTab & vbTab & "Wait 1"}, f.RTB.Lines.Take(2))
+    End Sub
+
+    ' The word at the caret is looked for from the next line on, the last line too, and the
+    ' search goes round to the top.
+    <Fact>
+    Public Sub NextOccurrence_FindsTheWordAtTheCaret()
+        Dim f As Form1 = Start("Wait 1" & vbLf & "Beep" & vbLf & "Wait 2")
+        SelectText(f, 0, 2)
+        f.menu_NextOccurrence.PerformClick()
+        Assert.Equal(f.RTB.GetFirstCharIndexFromLine(2), f.RTB.SelectionStart)
+        Assert.Equal("Wait", f.RTB.SelectedText)
+        SelectText(f, 2, 0)
+        f.menu_NextOccurrence.PerformClick()
+        Assert.Equal(0, f.RTB.SelectionStart)
+    End Sub
+
+    ' A declaration is the word standing whole, outside comments: "ax" and a comment do not count.
+    <Fact>
+    Public Sub Declaration_IsTheWordStandingWhole()
+        Dim f As Form1 = Start("Print x" & vbLf & "ax 1" & vbLf & "Beep ' x" & vbLf & "SetName x 2")
+        SelectText(f, 0, 6)
+        f.menu_Declaration.PerformClick()
+        Assert.Equal(f.RTB.GetFirstCharIndexFromLine(3) + 8, f.RTB.SelectionStart)
+    End Sub
+
+    <Fact>
+    Public Sub ZoomAndTransparency_FollowTheirTrackBars()
+        Dim f As Form1 = Start("Beep")
+        f.tkbar_Zoom.Value = 20
+        Assert.Equal(2.0F, f.RTB.ZoomFactor)
+        f.tkbar_Transparency.Value = 50
+        Assert.Equal(0.5, f.Opacity, 2)
+    End Sub
+
+End Class
