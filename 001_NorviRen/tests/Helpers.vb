@@ -33,16 +33,17 @@ Public MustInherit Class EditorTest
         Return Show()
     End Function
 
+    Private Shown As Form1
+
     Protected Function Show() As Form1
-        Dim f As Form1 = Global.NorviRen.My.MyProject.Forms.Form1
-        f.Show()
+        Shown = Global.NorviRen.My.MyProject.Forms.Form1
+        Shown.Show()
         Application.DoEvents()
-        Return f
+        Return Shown
     End Function
 
     Protected Sub CloseForm()
-        Global.NorviRen.My.MyProject.Forms.Form1.Close()
-        Global.NorviRen.My.MyProject.Forms.Form1 = Nothing
+        Shown.Close()
     End Sub
 
     Protected Function ColorAt(ByVal f As Form1, ByVal line As Integer, Optional ByVal column As Integer = 0) As Color

@@ -34,32 +34,11 @@ Public Class StartAndSettingsTests
         Dim f As Form1 = Start("Beep")
         Dim chosen As String = IO.Path.Combine(Here, "Chosen.txt")
         IO.File.WriteAllText(chosen, "Wait 7")
-        Dim user As New Timer With {.Interval = 500}
-        AddHandler user.Tick,
-            Sub()
-                For Each dialog As Form In Application.OpenForms
-                    Dim boxes As List(Of Control) = AllControls(dialog)
-                    Dim open As Button = boxes.OfType(Of Button).FirstOrDefault(Function(b) b.Text.Replace("&", "") = "Open")
-                    If open Is Nothing Then Continue For
-                    user.Stop()
-                    boxes.OfType(Of ComboBox).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = chosen
-                    open.PerformClick()
-                    Return
-                Next
-            End Sub
-        user.Start()
+        FileDialogUser.Choose(chosen)
         f.menu_Open.PerformClick()
         Assert.Equal(chosen, FileName)
         Assert.Equal("Wait 7", f.RTB.Text)
     End Sub
-
-    Private Shared Function AllControls(ByVal parent As Control) As List(Of Control)
-        AllControls = New List(Of Control)
-        For Each c As Control In parent.Controls
-            AllControls.Add(c)
-            AllControls.AddRange(AllControls(c))
-        Next
-    End Function
 
     <Fact>
     Public Sub Start_WithNoFile_HidesTheTextAndItsCommands()

@@ -412,7 +412,8 @@ Module Module_SaveLoad
     Friend Function RemoveExtension(ByVal str As String) As String
         On Error Resume Next
         ' Example: "C:\a\pic.png" gives "C:\a\pic".
-        Return System.IO.Path.GetDirectoryName(str) & "\" & System.IO.Path.GetFileNameWithoutExtension(str)
+        ' Path.Combine puts the platform's separator: Image.Save hands the name on as it is.
+        Return System.IO.Path.Combine(System.IO.Path.GetDirectoryName(str), System.IO.Path.GetFileNameWithoutExtension(str))
     End Function
 
     Friend Sub EnsureFileInAppFolders()

@@ -39,6 +39,53 @@ Module Module_Vectorize
 	Friend BlackLevel As Integer
 #End Region
 
+#Region " Gray bitmap:  the loaded image in grey "
+
+	' The loaded image in grey: R, G and B of each pixel hold the same value.
+	' It keeps the resolution of the loaded image, so its size in millimetres is known.
+	Friend GrayBitmap As Bitmap
+
+	Friend Sub GrayBitmap_FromImage(img As Image)
+		' Transparent parts count as white paper
+		GrayBitmap = New Bitmap(img.Width, img.Height, Imaging.PixelFormat.Format32bppArgb)
+		GrayBitmap.SetResolution(img.HorizontalResolution, img.VerticalResolution)
+		Using g As Graphics = Graphics.FromImage(GrayBitmap)
+			g.Clear(Color.White)
+			g.DrawImage(img, 0, 0, img.Width, img.Height)
+		End Using
+		Dim bmpData As Imaging.BitmapData = LockAll(GrayBitmap)
+		Dim bytes(bmpData.Stride * bmpData.Height - 1) As Byte
+		Runtime.InteropServices.Marshal.Copy(bmpData.Scan0, bytes, 0, bytes.Length)
+		' Bytes are in the order B, G, R, A; the grey is the luminance
+		For i As Integer = 0 To bytes.Length - 4 Step 4
+			Dim gray As Byte = CByte((bytes(i) * 114 + bytes(i + 1) * 587 + bytes(i + 2) * 299) \ 1000)
+			bytes(i) = gray : bytes(i + 1) = gray : bytes(i + 2) = gray
+		Next
+		Runtime.InteropServices.Marshal.Copy(bytes, 0, bmpData.Scan0, bytes.Length)
+		GrayBitmap.UnlockBits(bmpData)
+	End Sub
+
+	' Copies the grey of every pixel into PixArray(x, y), through LockBits in one go
+	Friend Sub GrayBitmap_to_ByteArray(bmp As Bitmap, ByRef PixArray(,) As Byte)
+		Dim bmpData As Imaging.BitmapData = LockAll(bmp)
+		Dim bytes(bmpData.Stride * bmpData.Height - 1) As Byte
+		Runtime.InteropServices.Marshal.Copy(bmpData.Scan0, bytes, 0, bytes.Length)
+		bmp.UnlockBits(bmpData)
+		PixArray = New Byte(bmp.Width - 1, bmp.Height - 1) {}
+		For y As Integer = 0 To bmp.Height - 1
+			For x As Integer = 0 To bmp.Width - 1
+				PixArray(x, y) = bytes(y * bmpData.Stride + x * 4)
+			Next
+		Next
+	End Sub
+
+	Private Function LockAll(bmp As Bitmap) As Imaging.BitmapData
+		Return bmp.LockBits(New Rectangle(0, 0, bmp.Width, bmp.Height), _
+							Imaging.ImageLockMode.ReadWrite, Imaging.PixelFormat.Format32bppArgb)
+	End Function
+
+#End Region
+
 #Region " Vector classes:  a vector is a collection of PointsF "
 
 	' A vector is essentially a list o points
