@@ -115,13 +115,13 @@ Public Class Form1
         Me.Close()
     End Sub
 
-    Private Sub menu_Edit_DropDownOpening(ByVal sender As Object, ByVal e As System.EventArgs) Handles menu_Edit.DropDownOpening, menu_Go.DropDownOpening
+    Private Sub EditAndGo_DropDownOpening(ByVal sender As Object, ByVal e As System.EventArgs) Handles menu_Edit.DropDownOpening, menu_Go.DropDownOpening
         menu_Undo.Enabled = RTB.Editor_CanUndo
         menu_Redo.Enabled = RTB.Editor_CanRedo
         menu_HistoryBack.Enabled = RTB.Editor_CanHistoryBack
         menu_HistoryForward.Enabled = RTB.Editor_CanHistoryForward
     End Sub
-    Private Sub menu_Edit_DropDownClosed(ByVal sender As Object, ByVal e As System.EventArgs) Handles menu_Edit.DropDownClosed, menu_Go.DropDownClosed
+    Private Sub EditAndGo_DropDownClosed(ByVal sender As Object, ByVal e As System.EventArgs) Handles menu_Edit.DropDownClosed, menu_Go.DropDownClosed
         ' The shortcut keys stay on: each command checks for itself whether it can run.
         menu_Undo.Enabled = True
         menu_Redo.Enabled = True

@@ -645,6 +645,8 @@ Public Class SyntaxRichTextBox
     '============
     Friend Sub OverwriteMode_Toggle()
         OverwriteMode = Not OverwriteMode
+        ' The caret shapes come from user32, which only Windows has.
+        If Not Pribevel.OperatingSystemIsWindows Then Return
         If Not OverwriteMode Then
             ' The caret height is (Font.Height - 1) scaled by zoom: a height of 21 at zoom 0.8
             ' gives 16 pixels.
@@ -653,6 +655,7 @@ Public Class SyntaxRichTextBox
         End If
     End Sub
     Friend Sub OverwriteMode_ShowCaret(ByRef rtb As SyntaxRichTextBox)
+        If Not Pribevel.OperatingSystemIsWindows Then Return
         ' Here OverwriteMode only changes the caret shape. The block caret is recreated after each
         ' key release and mouse press.
         If OverwriteMode Then

@@ -103,6 +103,16 @@ Public Class CommandTests
         Assert.Equal(f.RTB.GetFirstCharIndexFromLine(3) + 8, f.RTB.SelectionStart)
     End Sub
 
+    ' Insert changes the caret's shape through user32 on Windows; here the editor goes on.
+    <Fact>
+    Public Sub InsertKey_LeavesTheEditorWorking()
+        Dim f As Form1 = Start("Beep")
+        Raise(f.RTB, "OnKeyDown", New KeyEventArgs(Keys.Insert))
+        Raise(f.RTB, "OnKeyUp", New KeyEventArgs(Keys.Insert))
+        Raise(f.RTB, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0))
+        Assert.True(f.RTB.Visible)
+    End Sub
+
     <Fact>
     Public Sub ZoomAndTransparency_FollowTheirTrackBars()
         Dim f As Form1 = Start("Beep")

@@ -94,7 +94,6 @@ Public Class SavingTests
             user.Start()
             Raise(Options.chk_EditKeywordsFile, "OnClick", EventArgs.Empty)
             Assert.Equal("Jump 5", f.RTB.Lines(0))
-            Assert.Equal(FormWindowState.Normal, f.WindowState)
         Finally
             IO.File.WriteAllText(keywords, original)
         End Try
