@@ -48,7 +48,10 @@ Module Module_Vectorize
 	Friend Sub GrayBitmap_FromImage(img As Image)
 		' Transparent parts count as white paper
 		GrayBitmap = New Bitmap(img.Width, img.Height, Imaging.PixelFormat.Format32bppArgb)
-		GrayBitmap.SetResolution(img.HorizontalResolution, img.VerticalResolution)
+		' A resolution that the file does not tell reads as 0: the default then stays
+		If img.HorizontalResolution > 0 And img.VerticalResolution > 0 Then
+			GrayBitmap.SetResolution(img.HorizontalResolution, img.VerticalResolution)
+		End If
 		Using g As Graphics = Graphics.FromImage(GrayBitmap)
 			g.Clear(Color.White)
 			g.DrawImage(img, 0, 0, img.Width, img.Height)

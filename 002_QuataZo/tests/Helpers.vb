@@ -40,7 +40,7 @@ Public MustInherit Class QuataZoTest
                     bmp.SetPixel(x, y, Color.FromArgb(g, g, g))
                 Next
             Next
-            bmp.Save(file, Imaging.ImageFormat.Png)
+            bmp.Save(file, If(name.EndsWith(".bmp"), Imaging.ImageFormat.Bmp, Imaging.ImageFormat.Png))
         End Using
         Return file
     End Function

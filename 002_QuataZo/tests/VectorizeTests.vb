@@ -20,7 +20,8 @@ Public Class VectorizeTests
     <Fact>
     Public Sub OpenImage_ThroughADialog_IsVectorizedAndShown()
         Dim f As Form1 = Show()
-        Dim image As String = MakeImage("Open.png", 40, 30, 0)
+        ' A BMP, whose resolution reads as 0 here
+        Dim image As String = MakeImage("Open.bmp", 40, 30, 0)
         FileDialogUser.Choose(image)
         f.menu_OpenImage.PerformClick()
         Assert.Equal(image, ImageFile)
