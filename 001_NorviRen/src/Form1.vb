@@ -15,6 +15,7 @@ Public Class Form1
         LoadFile()
         ShowHideTextAndTools()
         RTB.RestoreSelectionAndScroll(OldScrollData)
+        RTB.ShowLinesCount()
         ApplyEditorProps(True)
         EventsAreEnabled = True
     End Sub

@@ -1234,7 +1234,7 @@ Public Class SyntaxRichTextBox
     ''' </summary>
     Private Sub SetZoomByMouseWheel(Delta As Integer)
         With Form1.tkbar_Zoom
-            .Value += If(Delta < 0, -1, 1)
+            .Value = Math.Max(.Minimum, Math.Min(.Maximum, .Value + If(Delta < 0, -1, 1)))
         End With
     End Sub
 
@@ -1247,11 +1247,12 @@ Public Class SyntaxRichTextBox
 
     Private Sub SyntaxRichTextBox_KeyDown(sender As Object, e As KeyEventArgs) Handles MyClass.KeyDown
         Select Case e.KeyCode
-            ' Navigation keys leave no pending edit; any other key marks one to be recorded in
-            ' undo and history.
+            ' Navigation keys and modifier keys alone leave no pending edit; any other key marks
+            ' one to be recorded in undo and history.
             Case Keys.PageUp, Keys.PageDown, Keys.End, Keys.Home
             Case Keys.Left, Keys.Right
             Case Keys.Up, Keys.Down
+            Case Keys.ShiftKey, Keys.ControlKey, Keys.Menu
             Case Else
                 UndoAndHistoryTextReady = True
         End Select
@@ -1277,6 +1278,17 @@ Public Class SyntaxRichTextBox
             Case Keys.Enter, Keys.Up, Keys.Down
                 TrimRightSpacesFromLine(GetLineFromCharIndex(SelectionStart))
         End Select
+        ' Mono's RichTextBox puts the caret past the end of a line whose line break has a colour
+        ' run of its own when Up or Down reaches exactly that line's end, and typing there ends the
+        ' program; so outside Windows the caret goes to the same column, or the line's end, here.
+        If (e.KeyData = Keys.Up Or e.KeyData = Keys.Down) AndAlso Not Pribevel.OperatingSystemIsWindows Then
+            Dim FromLine As Integer = GetLineFromCharIndex(SelectionStart)
+            Dim ToLine As Integer = FromLine + If(e.KeyData = Keys.Up, -1, 1)
+            If ToLine >= 0 AndAlso ToLine < Lines.Length Then
+                Me.Select(GetFirstCharIndexFromLine(ToLine) + Math.Min(SelectionStart - GetFirstCharIndexFromLine(FromLine), Lines(ToLine).Length), 0)
+            End If
+            e.Handled = True
+        End If
 
 
         LastKeyPressed = e.KeyCode

@@ -3,6 +3,11 @@ Imports NorviRen
 Public Class CommandTests
     Inherits EditorTest
 
+    Private Const WM_KEYDOWN As Integer = &H100
+    Private Const WM_CHAR As Integer = &H102
+    Private Const WM_MOUSEWHEEL As Integer = &H20A
+    Private Const MK_CONTROL As Integer = &H8
+
     <Fact>
     Public Sub UndoAndRedo_GoBackAndForthThroughTheControlsSnapshots()
         Dim f As Form1 = Start("Beep" & vbLf & "Wait 1")
@@ -11,6 +16,8 @@ Public Class CommandTests
         f.menu_Delete.PerformClick()
         Assert.Equal("", f.RTB.Lines(0))
         Assert.True(f.RTB.Editor_CanUndo)
+        ' Ctrl+Z from the keyboard: Ctrl goes down first, which is no edit.
+        Raise(f.RTB, "OnKeyDown", New KeyEventArgs(Keys.ControlKey Or Keys.Control))
         f.menu_Undo.PerformClick()
         Assert.Equal({"Beep", "Wait 1"}, f.RTB.Lines.Take(2))
         Assert.True(f.RTB.Editor_CanRedo)
@@ -26,7 +33,10 @@ Public Class CommandTests
         f.menu_NextOccurrence.PerformClick()
         Dim found As Integer = f.RTB.SelectionStart
         Assert.True(f.RTB.Editor_CanHistoryBack)
+        ' Alt+Left from the keyboard: Alt goes down first and comes up last, and is no edit.
+        Raise(f.RTB, "OnKeyDown", New KeyEventArgs(Keys.Menu Or Keys.Alt))
         f.menu_HistoryBack.PerformClick()
+        Raise(f.RTB, "OnKeyUp", New KeyEventArgs(Keys.Menu))
         Assert.Equal(0, f.RTB.SelectionStart)
         Assert.True(f.RTB.Editor_CanHistoryForward)
         f.menu_HistoryForward.PerformClick()
@@ -113,9 +123,27 @@ Public Class CommandTests
         Assert.True(f.RTB.Visible)
     End Sub
 
+    ' Up reaches exactly the end of the line above; typing goes on at the caret, there and below.
+    <Fact>
+    Public Sub UpAndDown_MoveTheCaret_AndTypingGoesOnThere()
+        Dim f As Form1 = Start("Wait 3" & vbLf & "Wait 3")
+        SelectText(f, 1, 6)
+        Send(f.RTB, WM_KEYDOWN, Keys.Up)
+        Send(f.RTB, WM_CHAR, AscW("x"c))
+        Send(f.RTB, WM_KEYDOWN, Keys.Down)
+        Send(f.RTB, WM_CHAR, AscW("y"c))
+        Assert.Equal({"Wait 3x", "Wait 3y"}, f.RTB.Lines.Take(2))
+    End Sub
+
+    ' Ctrl+wheel steps the zoom bar, and stops at its ends.
     <Fact>
     Public Sub ZoomAndTransparency_FollowTheirTrackBars()
         Dim f As Form1 = Start("Beep")
+        f.tkbar_Zoom.Value = 40
+        Send(f.RTB, WM_MOUSEWHEEL, 120 * 65536 + MK_CONTROL)
+        Assert.Equal(40, f.tkbar_Zoom.Value)
+        Send(f.RTB, WM_MOUSEWHEEL, -120 * 65536 + MK_CONTROL)
+        Assert.Equal(39, f.tkbar_Zoom.Value)
         f.tkbar_Zoom.Value = 20
         Assert.Equal(2.0F, f.RTB.ZoomFactor)
         f.tkbar_Transparency.Value = 50

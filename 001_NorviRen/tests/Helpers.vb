@@ -35,7 +35,9 @@ Public MustInherit Class EditorTest
 
     Private Shown As Form1
 
+    ' Each start begins with events off, as the program's own start does.
     Protected Function Show() As Form1
+        EventsAreEnabled = False
         Shown = Global.NorviRen.My.MyProject.Forms.Form1
         Shown.Show()
         Application.DoEvents()
@@ -61,6 +63,15 @@ Public MustInherit Class EditorTest
     Protected Shared Sub Raise(ByVal c As Control, ByVal onEvent As String, ByVal e As EventArgs)
         Dim m As Reflection.MethodInfo = c.GetType.GetMethod(onEvent, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic, Nothing, {e.GetType}, Nothing)
         m.Invoke(c, {e})
+        Application.DoEvents()
+    End Sub
+
+    ''' <summary>
+    ''' Sends a window message to the control, as the keyboard or the mouse does.
+    ''' </summary>
+    Protected Shared Sub Send(ByVal c As Control, ByVal msg As Integer, ByVal wParam As Integer)
+        Dim m As Message = Message.Create(c.Handle, msg, New IntPtr(wParam), IntPtr.Zero)
+        c.GetType.GetMethod("WndProc", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(c, {m})
         Application.DoEvents()
     End Sub
 

@@ -72,6 +72,7 @@ Public Class StartAndSettingsTests
         Assert.True(f.Save_EachChange)
         Assert.False(f.Save_ClosingApp)
         Assert.Equal("ait", f.RTB.SelectedText)
+        Assert.StartsWith("Ln: 2  Col: 2", f.Label_Lines.Text)
     End Sub
 
 End Class

@@ -17,12 +17,11 @@ Public Class Form1
     ' =================================================================================================
     ''' <summary>
     ''' Loads ImageFile in grey, or when its path is gone the file of the same name in Media, and
-    ''' vectorizes it.
+    ''' vectorizes it. An image found nowhere leaves the loaded one, vectorized again.
     ''' </summary>
     Private Sub LoadImage()
-        If ImageFile = "" Then Return
-        EnsureFileInAppFolders()
-        If Not IO.File.Exists(ImageFile) Then Return
+        If ImageFile <> "" Then EnsureFileInAppFolders()
+        If Not IO.File.Exists(ImageFile) Then Vectorize() : Return
         ' Through a stream, which takes the same paths as the other file calls
         Using fs As IO.Stream = IO.File.OpenRead(ImageFile), img As Image = Image.FromStream(fs)
             GrayBitmap_FromImage(img)

@@ -404,7 +404,7 @@ Module Module_SaveLoad
         ' Deletes permanently and never uses the recycle bin. Only error dialogs are shown to the
         ' user.
         If My.Computer.FileSystem.FileExists(filename) Then _
-            My.Computer.FileSystem.DeleteFile(filename, _
+            FileIO.FileSystem.DeleteFile(filename, _
                                               FileIO.UIOption.OnlyErrorDialogs, _
                                               FileIO.RecycleOption.DeletePermanently)
     End Sub

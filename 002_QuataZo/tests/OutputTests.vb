@@ -10,8 +10,9 @@ Public Class OutputTests
                 New KeyValuePair(Of String, Byte())("png", {&H89, &H50}),
                 New KeyValuePair(Of String, Byte())("jpg", {&HFF, &HD8}),
                 New KeyValuePair(Of String, Byte())("bmp", {&H42, &H4D})}
+            ' Saved over an older file of the same name
             Dim file As String = IO.Path.Combine(Here, "Saved." & format.Key)
-            IO.File.Delete(file)
+            IO.File.WriteAllText(file, "old")
             FileDialogUser.Choose(file)
             f.menu_SaveImage.PerformClick()
             Assert.Equal(format.Value, IO.File.ReadAllBytes(file).Take(2))
@@ -40,6 +41,8 @@ Public Class OutputTests
         f.txt_ToolSize.Text = "2"
         f.chk_CenterOnPaper.Checked = False
         f.Bounds = New Rectangle(50, 40, 700, 500)
+        ' The settings' image is now found nowhere: the loaded one is vectorized with them.
+        IO.File.Delete(IO.Path.Combine(Here, "Named.png"))
         FileDialogUser.Choose(file)
         f.menu_LoadSettings.PerformClick()
         Assert.Equal(12, f.txt_RowsNumber.NumericValueInteger)
