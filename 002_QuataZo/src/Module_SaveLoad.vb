@@ -405,8 +405,8 @@ Module Module_SaveLoad
         ' user.
         If My.Computer.FileSystem.FileExists(filename) Then _
             FileIO.FileSystem.DeleteFile(filename, _
-                                              FileIO.UIOption.OnlyErrorDialogs, _
-                                              FileIO.RecycleOption.DeletePermanently)
+                                         FileIO.UIOption.OnlyErrorDialogs, _
+                                         FileIO.RecycleOption.DeletePermanently)
     End Sub
 
     Friend Function RemoveExtension(ByVal str As String) As String
