@@ -297,8 +297,11 @@ Module Module_SaveLoad
             tf.WriteLine(TabString("OldSelectionLastChar", OldScrollData.OldSelectionLastChar))
             tf.WriteLine(TabString("OldSelectionLength", OldScrollData.OldSelectionLength))
             tf.WriteLine(TabString("OldSelectionStart", OldScrollData.OldSelectionStart))
+            ' A write that fails shows here rather than at Close
+            tf.Flush()
 
         Catch
+            MsgBox("Settings save error", MsgBoxStyle.Exclamation)
         End Try
         Try
             tf.Close()
@@ -418,12 +421,16 @@ Module Module_SaveLoad
         ofd.DefaultExt = ".txt"
 
         ' The keystrokes must be queued before ShowDialog, because ShowDialog blocks until the
-        ' dialog closes.
-        SendKeys.Send("+{TAB}+{TAB}" & ofd.FileName & "{TAB}{TAB}")
-        SendKeys.Send("{HOME}{END}")
+        ' dialog closes. Characters that SendKeys reads as keys go in braces. Mono's SendKeys
+        ' takes no braced characters, and its keys leave Mono's name box empty: only Windows sends.
+        If Pribevel.OperatingSystemIsWindows Then
+            SendKeys.Send("+{TAB}+{TAB}" & System.Text.RegularExpressions.Regex.Replace(ofd.FileName, "[+^%~(){}[\]]", "{$0}") & "{TAB}{TAB}")
+            SendKeys.Send("{HOME}{END}")
+        End If
         If ofd.ShowDialog = DialogResult.OK Then
             FileName = ofd.FileName
         End If
+        ofd.Dispose()
     End Sub
 
     ' ----------------------------------------------------------------------------

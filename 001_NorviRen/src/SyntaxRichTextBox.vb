@@ -205,6 +205,8 @@ Public Class SyntaxRichTextBox
         SelectLine(nline)
         SelectionColor = Color_Text
         SelectionBackColor = Color_ActiveBack
+        ' A line of indentation alone holds no command, so it is no error either.
+        If L.Trim = "" Then Exit Sub
 
         ' The result is -1 for no comment, 0 for an all-comment line, else the comment position,
         ' and L keeps only the code part. A line with only whitespace before the apostrophe also

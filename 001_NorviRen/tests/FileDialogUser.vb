@@ -5,8 +5,12 @@
 ''' </summary>
 Public Module FileDialogUser
 
+    ' The messages answered after the last choice, the overwrite question among them
+    Public Answered As Integer
+
     Public Sub Choose(ByVal file As String)
         Dim answering As Boolean = False
+        Answered = 0
         Dim user As New Timer With {.Interval = 300}
         AddHandler user.Tick,
             Sub()
@@ -18,6 +22,8 @@ Public Module FileDialogUser
                         controls.OfType(Of ComboBox).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = file
                         answering = button.Text.Replace("&", "") = "Save" AndAlso IO.File.Exists(file)
                         If Not answering Then user.Stop()
+                    Else
+                        Answered += 1
                     End If
                     ' Pressed after this tick, so that the next tick can answer a message
                     dialog.BeginInvoke(New MethodInvoker(AddressOf button.PerformClick))

@@ -29,9 +29,11 @@ Public Class StartAndSettingsTests
     End Sub
 
     ' The test plays the user in the file dialog: it types the file's name and presses Open.
+    ' The dialog starts at the current file, whose braces are no keys to type.
     <Fact>
     Public Sub OpenCommand_LoadsTheChosenFile()
         Dim f As Form1 = Start("Beep")
+        FileName = IO.Path.Combine(Here, "Test {2}.txt")
         Dim chosen As String = IO.Path.Combine(Here, "Chosen.txt")
         IO.File.WriteAllText(chosen, "Wait 7")
         FileDialogUser.Choose(chosen)

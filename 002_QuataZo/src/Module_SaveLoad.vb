@@ -254,11 +254,14 @@ Module Module_SaveLoad
             f.WriteLine(TabString("Feed", Form1.txt_Feed.NumericValueInteger))
             f.WriteLine(TabString("Rapids", Form1.txt_Rapids.NumericValueInteger))
             f.WriteLine(TabString("Acceleration", Form1.txt_Acceleration.NumericValueInteger))
+            ' A write that fails shows here rather than at Close
+            f.Flush()
 
         Catch
+            MsgBox("Settings save error", MsgBoxStyle.Exclamation)
         End Try
-        ' f is still Nothing if CreateText failed. The resulting exception is swallowed here, just
-        ' like any write error above.
+        ' f is still Nothing if CreateText failed, and Close fails again after a failed write;
+        ' both were told above, so the exception is swallowed here.
         Try
             f.Close()
         Catch

@@ -118,20 +118,21 @@ Module Module_Vectorize
 		g.SmoothingMode = Drawing2D.SmoothingMode.HighSpeed
 		g.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
 		g.Clear(Color.White)
-		If VecList Is Nothing Then Return bmp
+		If VecList Is Nothing Then g.Dispose() : Return bmp
 
 		For Each v As Vector In VecList.vectors
-			' The negative start means the first point of each vector only moves the pen. A vector
-			' with a single point draws nothing.
+			' The start at -999 means the first point of each vector only moves the pen; the zigzag
+			' may take later points below 0. A vector with a single point draws nothing.
 			Dim x1 As Single = -999
 			Dim y1 As Single
 			For Each p As PointF In v.points
 				Dim xf As Single = p.X * w
 				Dim yf As Single = p.Y * h
-				If x1 >= 0 Then g.DrawLine(Pens.Black, x1, y1, xf, yf)
+				If x1 <> -999 Then g.DrawLine(Pens.Black, x1, y1, xf, yf)
 				x1 = xf : y1 = yf
 			Next
 		Next
+		g.Dispose()
 		Return bmp
 	End Function
 

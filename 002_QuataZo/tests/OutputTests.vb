@@ -35,6 +35,10 @@ Public Class OutputTests
         FileDialogUser.Choose(file)
         f.menu_SaveSettings.PerformClick()
         Assert.DoesNotContain(IO.File.ReadAllLines(file), Function(l) l.StartsWith("Form1_"))
+        ' A file that takes no writes: a message says so.
+        FileDialogUser.Choose("/dev/full")
+        f.menu_SaveSettings.PerformClick()
+        Assert.Equal(1, FileDialogUser.Answered)
 
         f.txt_RowsNumber.Text = "40"
         f.txt_Feed.Text = "99"
