@@ -98,10 +98,10 @@ Module Module_SaveLoad
         p.WaitForExit()
     End Sub
     ''' <summary>
-    ''' Returns once the key (a Keys value) is up, so that holding it does not repeat the command.
+    ''' Returns once the key is up, so that holding it does not repeat the command.
     ''' </summary>
-    Friend Sub WaitKeyOff(ByVal key As Integer)
-        Do While KeysDown.Contains(CType(key, Keys))
+    Friend Sub WaitKeyOff(ByVal key As Keys)
+        Do While KeysDown.Contains(key)
             Application.DoEvents()
             Threading.Thread.Sleep(10)
         Loop

@@ -866,7 +866,7 @@ Public Class SyntaxRichTextBox
         '========================================================================
         Refresh()
         Application.DoEvents()
-        WaitKeyOff(86)
+        WaitKeyOff(Keys.V)
         '========================================================================
         Dim p1 As Integer
         Dim p2 As Integer
