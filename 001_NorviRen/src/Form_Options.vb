@@ -55,7 +55,6 @@ Public Class Form_Options
         ' that changes while the text is recoloured.
         EventsAreEnabled = False
         Dim d As SyntaxRichTextBox.ScrollData
-        Dim p As Integer = Form1.RTB.SelectionStart
         Form1.RTB.SaveSelectionAndScroll(d)
 
         Form1.RTB.ColorAllLines()

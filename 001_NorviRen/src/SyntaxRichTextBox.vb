@@ -130,15 +130,12 @@ Public Class SyntaxRichTextBox
     Friend Sub ColorAllLines()
         Dim ev_IsEnabled As Boolean = EventsAreEnabled
         Dim Pa_IsEnabled As Boolean = PaintEventEnabled
-        Dim enabled As Boolean = Me.Enabled
         Cursor.Current = Cursors.WaitCursor
 
         EventsAreEnabled = False
         PaintEventEnabled = False
         Me.Enabled = False
 
-        Dim subWatch As New Stopwatch
-        subWatch.Start()
         RTB_Lines = Lines
         Dim SD As ScrollData
         SaveSelectionAndScroll(SD)
@@ -178,7 +175,6 @@ Public Class SyntaxRichTextBox
     Private Sub ColorSingleLine(i As Integer)
         Dim Pa_IsEnabled As Boolean = PaintEventEnabled
         Dim ev_IsEnabled As Boolean = EventsAreEnabled
-        Dim enabled As Boolean = Me.Enabled
         EventsAreEnabled = False
         PaintEventEnabled = False
         Dim start As Integer = SelectionStart
@@ -451,14 +447,12 @@ Public Class SyntaxRichTextBox
     End Sub
 
     Friend Function GetFirstSelectedLine() As Integer
-        Dim FirstSelectedLine As Integer = GetLineFromCharIndex(SelectionStart)
-        Return FirstSelectedLine
+        Return GetLineFromCharIndex(SelectionStart)
     End Function
     Friend Function GetLastSelectedLine() As Integer
         ' Uses the selection end, so a selection ending exactly at a line start counts that line
         ' too.
-        Dim LastSelectedLine As Integer = GetLineFromCharIndex(SelectionStart + SelectionLength)
-        Return LastSelectedLine
+        Return GetLineFromCharIndex(SelectionStart + SelectionLength)
     End Function
     Friend Function GetFirstVisibleLine() As Integer
         Return GetLineFromCharIndex(GetCharIndexFromPosition(New Point(1, 1)))
@@ -869,7 +863,6 @@ Public Class SyntaxRichTextBox
         WaitKeyOff(Keys.V)
         '========================================================================
         Dim p1 As Integer
-        Dim p2 As Integer
         Dim newtext As String
         Dim lineStart As Integer
 
@@ -886,7 +879,6 @@ Public Class SyntaxRichTextBox
         '========================================================================
         newtext = Clipboard.GetText.Replace(vbCrLf, vbLf)
         lineStart = GetLineFromCharIndex(SelectionStart) ' <--------- Primo rigo
-        p2 = SelectionStart + SelectionLength - SelectedText.Length + newtext.Length ' <--------- cursore
         SelectedText = newtext
         ' update lines (excluding events)
         RTB_Lines = Lines

@@ -152,7 +152,6 @@ Module Module_Vectorize
 		' copying pixel by pixel it would take too much time
 		' for this reason we use LockBits and copy directly in the bmpData of the PixArray
 		' -----------------------------------------------------------------------------
-		Dim ScaleY As Single = CSng(sizeY / sizeX)
 		' PixArray is overwritten and indexed as (x, y), so every lookup below passes the column
 		' first.
 		GrayBitmap_to_ByteArray(GrayBitmap, PixArray)
