@@ -35,10 +35,12 @@ Public Class OutputTests
         FileDialogUser.Choose(file)
         f.menu_SaveSettings.PerformClick()
         Assert.DoesNotContain(IO.File.ReadAllLines(file), Function(l) l.StartsWith("Form1_"))
-        ' A file that takes no writes: a message says so.
-        FileDialogUser.Choose("/dev/full")
+        ' A file that takes no writes: after the overwrite question, a message says so.
+        Dim full As String = IO.Path.Combine(Here, "Full.txt")
+        Diagnostics.Process.Start("ln", "-sf /dev/full """ & full & """").WaitForExit()
+        FileDialogUser.Choose(full)
         f.menu_SaveSettings.PerformClick()
-        Assert.Equal(1, FileDialogUser.Answered)
+        Assert.Equal(2, FileDialogUser.Answered)
 
         f.txt_RowsNumber.Text = "40"
         f.txt_Feed.Text = "99"
